@@ -67,7 +67,7 @@ Public Class tenOutlookCalendar
                 ' A missing subject gets a placeholder so every row keeps four strings.
                 chars(2) = "**********"
             Else
-                chars(2) = New String(myitem.Subject.ToCharArray)
+                chars(2) = myitem.Subject
             End If
             chars(3) = myitem.AllDayEvent.ToString
             dates.Add(chars)
