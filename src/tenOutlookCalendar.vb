@@ -58,19 +58,19 @@ Public Class tenOutlookCalendar
 
         dates.Clear()
         For Each myitem In restrictedItems
-            Dim chars As String()
-            ReDim chars(3)
+            Dim row As String()
+            ReDim row(3)
 
-            chars(0) = myitem.Start.ToString
-            chars(1) = myitem.End.ToString
+            row(0) = myitem.Start.ToString
+            row(1) = myitem.End.ToString
             If myitem.Subject Is Nothing Then
                 ' A missing subject gets a placeholder so every row keeps four strings.
-                chars(2) = "**********"
+                row(2) = "**********"
             Else
-                chars(2) = myitem.Subject
+                row(2) = myitem.Subject
             End If
-            chars(3) = myitem.AllDayEvent.ToString
-            dates.Add(chars)
+            row(3) = myitem.AllDayEvent.ToString
+            dates.Add(row)
         Next
 
         myfolder = Nothing
